@@ -59,23 +59,7 @@ Public Class ReminderScanner
                 frm1.CheckBox8.Checked = Settings("sendas", Nothing, 0)
             End If
 
-            If frm1.CheckBox2.Checked Then
-                If IsNumeric(frm1.TextBox5.Text) Then
-                    ' A zero interval is replaced with 15 minutes, because a timer interval must
-                    ' be greater than zero. Minutes go back to milliseconds, so 15 becomes 900000;
-                    ' 0.5 becomes 30000.
-                    If CDec(frm1.TextBox5.Text) = 0 Then
-                        frm1.TextBox5.Text = 15
-                    End If
-                    frm1.Timer2.Interval = CDec(frm1.TextBox5.Text) * 60000
-                Else
-                    frm1.TextBox5.Text = 15
-                    frm1.Timer2.Interval = 15 * 60000
-                End If
-                frm1.Button1.Enabled = False
-                frm1.Timer1.Start()
-                frm1.Timer2.Start()
-            End If
+            If frm1.CheckBox2.Checked Then StartScan()
             frm1.Timer1.Interval = 1000
             toolTips()
             rMenu()
@@ -87,6 +71,26 @@ Public Class ReminderScanner
             If frm1.CheckBox6.Checked Then MsgBox("Main: " & ex.Message)
         End Try
 
+    End Sub
+
+    ' Starts scanning, from Main when auto-start is on and from the Start button.
+    Public Shared Sub StartScan()
+        If IsNumeric(frm1.TextBox5.Text) Then
+            ' A zero interval is replaced with 15 minutes, because a timer interval must
+            ' be greater than zero. Minutes go back to milliseconds, so 15 becomes 900000;
+            ' 0.5 becomes 30000.
+            If CDec(frm1.TextBox5.Text) = 0 Then
+                frm1.TextBox5.Text = 15
+            End If
+            frm1.Timer2.Interval = CDec(frm1.TextBox5.Text) * 60000
+        Else
+            frm1.TextBox5.Text = 15
+            frm1.Timer2.Interval = 15 * 60000
+        End If
+        frm1.Button1.Enabled = False
+        frm1.Timer1.Start()
+        frm1.Timer2.Start()
+        ExchangeStartSearch()
     End Sub
 
     Public Shared Sub ExchangeStartSend()
@@ -459,6 +463,9 @@ Public Class ReminderScanner
             request1usr.ContentType = "message/rfc822"
 
             myrequest0 = DirectCast(request1usr.GetResponse(), HttpWebResponse)
+            ' Closed before the MOVE: the SEARCH response is still open, and a server takes two
+            ' connections at a time.
+            myrequest0.Close()
 
             request2usr = DirectCast(WebRequest.Create(drafted), HttpWebRequest)
             request2usr.Credentials = myCredentials1usr
@@ -473,7 +480,6 @@ Public Class ReminderScanner
                 logging(eMailSender, eMail, eMailtxt, "Sent")
             End If
 
-            myrequest0.Close()
             myResponse.Close()
 
         Catch ex As Exception
@@ -481,7 +487,6 @@ Public Class ReminderScanner
                 logging(Nothing, eMail, ex.Message, "errors...")
             End If
             If frm1.CheckBox6.Checked Then MsgBox("SendReminderMail: " & ex.Message)
-            MsgBox("SendReminderMail: " & ex.Message)
         End Try
     End Sub
 
@@ -508,8 +513,8 @@ Public Class ReminderScanner
     ''' <summary>
     ''' Returns a three-slot array. Slot 0 holds the input with the first "(...)" removed and the
     ''' ends trimmed; slot 1 holds the text inside it. For example, "Call (bring notes) now" gives
-    ''' "Call  now" and "bring notes". Without both brackets, slot 0 is the input and slot 1 is
-    ''' Nothing.
+    ''' "Call  now" and "bring notes". Without a "(" followed by a ")", slot 0 is the input and slot
+    ''' 1 is Nothing.
     ''' </summary>
     Public Shared Function CutSub(ByVal instring As String) As Array
         Dim outString(2) As String
@@ -520,12 +525,10 @@ Public Class ReminderScanner
         Dim startp As Integer = 0
         Dim listp As Integer = 0
         Try
-            If instring.Contains("(") And instring.Contains(")") Then
-                startp = instring.IndexOf("(")
-                endp = instring.IndexOf(")")
-                ' If the first ")" comes before the first "(", the length is negative and
-                ' Substring throws, so Nothing is returned. Indexing that result in ExchangeSend
-                ' then fails, and that user's remaining reminders are skipped.
+            startp = instring.IndexOf("(")
+            ' The ")" is the first one after the "(", so a ")" before it is left in the text.
+            endp = instring.IndexOf(")", startp + 1)
+            If startp > -1 And endp > -1 Then
                 outString(1) = instring.Substring(startp + 1, endp - startp - 1)
                 outString(0) = instring.Remove(startp, endp - startp + 1).TrimEnd(" ").TrimStart(" ")
             Else

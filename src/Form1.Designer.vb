@@ -105,16 +105,16 @@ Partial Class Form1
         Me.CheckBox4.Size = New System.Drawing.Size(150, 22)
         Me.CheckBox4.Text = "Do not send (testing)"
         Me.CheckBox5.Location = New System.Drawing.Point(480, 40)
-        Me.CheckBox5.Size = New System.Drawing.Size(150, 22)
+        Me.CheckBox5.Size = New System.Drawing.Size(160, 22)
         Me.CheckBox5.Text = "+/-12 h (testing)"
         Me.CheckBox6.Location = New System.Drawing.Point(480, 64)
-        Me.CheckBox6.Size = New System.Drawing.Size(150, 22)
+        Me.CheckBox6.Size = New System.Drawing.Size(160, 22)
         Me.CheckBox6.Text = "Show error messages"
         Me.CheckBox7.Location = New System.Drawing.Point(480, 88)
-        Me.CheckBox7.Size = New System.Drawing.Size(150, 22)
+        Me.CheckBox7.Size = New System.Drawing.Size(160, 22)
         Me.CheckBox7.Text = "Scroll the log"
         Me.CheckBox8.Location = New System.Drawing.Point(480, 112)
-        Me.CheckBox8.Size = New System.Drawing.Size(150, 22)
+        Me.CheckBox8.Size = New System.Drawing.Size(160, 22)
         Me.CheckBox8.Text = "Send as calendar's user"
         '
         'Button1, Button2, Button3

@@ -463,8 +463,8 @@ Public Class ReminderScanner
             request1usr.ContentType = "message/rfc822"
 
             myrequest0 = DirectCast(request1usr.GetResponse(), HttpWebResponse)
-            ' Closed before the MOVE: the SEARCH response is still open, and a server takes two
-            ' connections at a time.
+            ' Closed before the MOVE: the SEARCH response may still hold a connection, and
+            ' HttpWebRequest opens at most two to one server.
             myrequest0.Close()
 
             request2usr = DirectCast(WebRequest.Create(drafted), HttpWebRequest)

@@ -224,12 +224,12 @@ Public Class ReminderScanner
                             ' CheckBox4 is test mode: recipients are logged but no mail is sent.
                             If frm1.CheckBox4.Checked Then
                             Else
-                                SendReminderMail(mailtoo(Cnt3), sub2, txt, exUser)
+                                SendReminderMail(mailtoo(Cnt3), txt, sub2, exUser)
                                 ' This pauses two seconds after each mail, which blocks this
                                 ' thread for that time.
                                 Threading.Thread.Sleep(2000)
                             End If
-                            If Cnt3 > 5 Then
+                            If Cnt3 >= 4 Then
                                 logging(exUser, Nothing, "Max 5 eMails per one reminder.")
                                 Exit For
                             End If
@@ -240,7 +240,7 @@ Public Class ReminderScanner
                             logging(exUser, Nothing, "Regular reminders..")
                         End If
                     End If
-                    If elm > 10 Then
+                    If elm >= 9 Then
                         logging(exUser, Nothing, "Max 10 reminders per time.")
                         Exit For
                     End If
@@ -418,13 +418,16 @@ Public Class ReminderScanner
 
             ' url1 only keys the credential cache, which matches requests by URI prefix. Both the
             ' drafts and the submission URLs fall under it.
-            url1 = "http://" & server1 & "/exchange/" & eMailSender
+            ' Any scheme is stripped from the URLs, as the search does; server1 stays as entered
+            ' for the banner check below.
+            Dim eServer As String = server1.Replace("http://", "").Replace("https://", "")
+            url1 = "http://" & eServer & "/exchange/" & eMailSender
             ' Moving the draft to this submission URI is what makes Exchange send it. The PUT
             ' alone only stores a draft.
-            senderDrop = "http://" & server1 & "/exchange/" & eMailSender & "/##DavMailSubmissionURI##/"
+            senderDrop = "http://" & eServer & "/exchange/" & eMailSender & "/##DavMailSubmissionURI##/"
             ' The draft path is built from the subject, so reminders with the same subject use the
             ' same draft URL.
-            drafted = "http://" & server1 & "/exchange/" & eMailSender & "/drafts/" & Uri.EscapeDataString(subject & "") & ".eml"
+            drafted = "http://" & eServer & "/exchange/" & eMailSender & "/drafts/" & Uri.EscapeDataString(subject & "") & ".eml"
 
             ' The body is wrapped with a banner line before and after only when both the server
             ' and the domain differ from these names.
@@ -439,8 +442,8 @@ Public Class ReminderScanner
             vbCrLf & "X-Mailer: test mailer" & _
             vbCrLf & "MIME-Version: 1.0" & _
             vbCrLf & "Content-Type: text/plain;" & _
-            vbCrLf & "Charset = ""iso-8859-1""" & _
-            vbCrLf & "Content-Transfer-Encoding: 7bit" & _
+            vbCrLf & " charset=""utf-8""" & _
+            vbCrLf & "Content-Transfer-Encoding: 8bit" & _
             vbCrLf & vbCrLf & _
             mailTxt
 

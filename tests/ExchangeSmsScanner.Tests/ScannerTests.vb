@@ -66,7 +66,8 @@ Public Class ScannerTests
             Line("jim", "Call :) (bring notes)", "anna@example.org | bob@example.org", due))
         Dim form As Form1 = MainForm()
         form.TextBox1.Text = "jim"
-        form.TextBox2.Text = server(0)
+        ' Entered with its scheme, which the search and the send both drop.
+        form.TextBox2.Text = "http://" & server(0)
         form.TextBox3.Text = "tester"
         form.TextBox4.Text = "secret"
         form.TextBox6.Text = "example"
@@ -96,9 +97,9 @@ Public Class ScannerTests
         Dim mails As String() = Array.ConvertAll(Directory.GetFiles(server(1)), Function(f) File.ReadAllText(f))
         Array.Sort(mails)
         Assert.Equal(2, mails.Length)
-        Assert.StartsWith("To: anna@example.org" & vbCrLf & "Subject: bring notes" & vbCrLf, mails(0))
-        Assert.StartsWith("To: bob@example.org" & vbCrLf & "Subject: bring notes" & vbCrLf, mails(1))
-        Assert.Contains(vbCrLf & "Call :)" & vbCrLf, mails(0))
+        Assert.StartsWith("To: anna@example.org" & vbCrLf & "Subject: Call :)" & vbCrLf, mails(0))
+        Assert.StartsWith("To: bob@example.org" & vbCrLf & "Subject: Call :)" & vbCrLf, mails(1))
+        Assert.Contains(vbCrLf & "bring notes" & vbCrLf, mails(0))
     End Sub
 
     <Fact>

@@ -120,9 +120,7 @@ Public Class ReminderScanner
 
         Dim eUser, ePass, eDomain As String
         Dim eServer, eUri As String
-        Dim eFilter, eFilter2 As String
-        eFilter = Nothing
-        eFilter2 = Nothing
+        Dim eFilter As String
 
         Try
             eUser = Settings("usa", Nothing, 0)
@@ -195,9 +193,7 @@ Public Class ReminderScanner
             ' Nodes are matched by their prefixed names as they appear in the response. If the
             ' server uses other prefixes, these lists come back empty.
             Dim displayNameNodes As XmlNodeList = xmlDOM.GetElementsByTagName("e:subject")
-            Dim dtstartNodes As XmlNodeList = xmlDOM.GetElementsByTagName("d:dtstart")
             Dim locationNodes As XmlNodeList = xmlDOM.GetElementsByTagName("d:location")
-            Dim thedtNodes As XmlNodeList = xmlDOM.GetElementsByTagName("d:remindernexttime")
             ' The result count is logged even when logging of mails is off.
             logging(exUser, displayNameNodes.Count, "DisplayNameNodes.Count")
 
@@ -302,9 +298,6 @@ Public Class ReminderScanner
             eUri = "http://" & eServer & "/exchange/" & exUser & "/calendar/"
 
             Dim filterNow As String
-            Dim filterNow2 As String
-
-            filterNow2 = Nothing
 
 
             If frm1.CheckBox5.Checked Then
@@ -407,9 +400,9 @@ Public Class ReminderScanner
             user1 = Settings("usa", Nothing, 0)
 
             ' CR and LF are replaced so a value cannot start a new header line in the raw message.
-            reciever = HeaderText(CStr(eMail))
+            reciever = HeaderText(eMail)
 
-            subject = HeaderText(CStr(eMailSub))
+            subject = HeaderText(eMailSub)
             mailTxt = eMailtxt
 
             ' Unless CheckBox8 is checked, mail goes out from the credential account's mailbox
@@ -521,12 +514,8 @@ Public Class ReminderScanner
     ''' </summary>
     Public Shared Function CutSub(ByVal instring As String) As Array
         Dim outString(2) As String
-        Dim outText As String = Nothing
-        Dim sub1 As String = Nothing
-        Dim sub2 As String = Nothing
         Dim endp As Integer = 0
         Dim startp As Integer = 0
-        Dim listp As Integer = 0
         Try
             startp = instring.IndexOf("(")
             ' The ")" is the first one after the "(", so a ")" before it is left in the text.

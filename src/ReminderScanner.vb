@@ -96,12 +96,12 @@ Public Class ReminderScanner
     Public Shared Sub ExchangeStartSend()
         Dim Cnt As Integer = 0
         Dim users As String()
-        Dim sender As String
+        Dim userList As String
         Try
-            sender = Settings("usrlst", Nothing, 0)
+            userList = Settings("usrlst", Nothing, 0)
             ' Users are separated by "|" and trimmed of spaces. An empty entry, for example from a
             ' trailing "|", is still requested.
-            users = sender.Split("|")
+            users = userList.Split("|")
             For Cnt = 0 To UBound(users)
                 frm1.Label2.BackColor = Color.PaleGreen
                 frm1.Label2.Text = "Sending: " & users(Cnt)
@@ -132,16 +132,16 @@ Public Class ReminderScanner
             eServer = eServer.Replace("https://", "")
             eUri = "http://" & eServer & "/exchange/" & exUser & "/calendar/"
 
-            Dim mailto, txt, sub2 As String
-            Dim mailtoo() As String
-            Dim displaynamexml() As Byte
+            Dim mailto, mailText, mailSubject As String
+            Dim mailAddresses() As String
+            Dim searchBody() As Byte
             Dim fromDate As String
             Dim toDate As String
             Dim elm As Integer
-            Dim Cnt3 As Integer
+            Dim mailCnt As Integer
 
             mailto = Nothing
-            txt = Nothing
+            mailText = Nothing
 
 
             If frm1.CheckBox5.Checked Then
@@ -179,11 +179,11 @@ Public Class ReminderScanner
             myRequest.Credentials = myCredentials
             myRequest.ContentType = "text/xml"
             myRequest.Method = "SEARCH"
-            displaynamexml = System.Text.Encoding.UTF8.GetBytes(eFilter)
+            searchBody = System.Text.Encoding.UTF8.GetBytes(eFilter)
             ' The length is the UTF-8 byte count, not the character count.
-            myRequest.ContentLength = displaynamexml.Length
+            myRequest.ContentLength = searchBody.Length
             Dim dataStream As Stream = myRequest.GetRequestStream()
-            dataStream.Write(displaynamexml, 0, displaynamexml.Length)
+            dataStream.Write(searchBody, 0, searchBody.Length)
             dataStream.Close()
             myRequest.Headers.Add("Translate", "F")
             Dim returnedData As HttpWebResponse = DirectCast(myRequest.GetResponse(), HttpWebResponse)
@@ -192,40 +192,40 @@ Public Class ReminderScanner
             xmlDOM.Load(responseStream)
             ' Nodes are matched by their prefixed names as they appear in the response. If the
             ' server uses other prefixes, these lists come back empty.
-            Dim displayNameNodes As XmlNodeList = xmlDOM.GetElementsByTagName("e:subject")
+            Dim subjectNodes As XmlNodeList = xmlDOM.GetElementsByTagName("e:subject")
             Dim locationNodes As XmlNodeList = xmlDOM.GetElementsByTagName("d:location")
             ' The result count is logged even when logging of mails is off.
-            logging(exUser, displayNameNodes.Count, "DisplayNameNodes.Count")
+            logging(exUser, subjectNodes.Count, "DisplayNameNodes.Count")
 
-            If displayNameNodes.Count > 0 Then
-                For elm = 0 To displayNameNodes.Count - 1
+            If subjectNodes.Count > 0 Then
+                For elm = 0 To subjectNodes.Count - 1
                     ' Subjects and locations are read by the same index, so each result must carry
                     ' both. The query's location > '' condition is what guarantees a location.
                     mailto = locationNodes(elm).InnerText
                     'cut out everything between "(" ")"
-                    sub2 = CutSub(displayNameNodes(elm).InnerText)(0)
+                    mailSubject = CutSub(subjectNodes(elm).InnerText)(0)
 
-                    txt = CutSub(displayNameNodes(elm).InnerText)(1)
+                    mailText = CutSub(subjectNodes(elm).InnerText)(1)
 
                     ' Locations without "@" are plain reminders, and nothing is sent for them.
                     If mailto.Contains("@") Then
                         ' Spaces are removed so that entries like "a@x | b@y" split into clean
                         ' addresses.
                         mailto = mailto.Replace(" ", "")
-                        mailtoo = mailto.Split("|")
-                        For Cnt3 = 0 To UBound(mailtoo)
+                        mailAddresses = mailto.Split("|")
+                        For mailCnt = 0 To UBound(mailAddresses)
                             If frm1.CheckBox1.Checked Then
-                                logging(exUser, mailtoo(Cnt3), sub2, "Pending..")
+                                logging(exUser, mailAddresses(mailCnt), mailSubject, "Pending..")
                             End If
                             ' CheckBox4 is test mode: recipients are logged but no mail is sent.
                             If frm1.CheckBox4.Checked Then
                             Else
-                                SendReminderMail(mailtoo(Cnt3), txt, sub2, exUser)
+                                SendReminderMail(mailAddresses(mailCnt), mailText, mailSubject, exUser)
                                 ' This pauses two seconds after each mail, which blocks this
                                 ' thread for that time.
                                 Threading.Thread.Sleep(2000)
                             End If
-                            If Cnt3 >= 4 Then
+                            If mailCnt >= 4 Then
                                 logging(exUser, Nothing, "Max 5 eMails per one reminder.")
                                 Exit For
                             End If
@@ -251,10 +251,10 @@ Public Class ReminderScanner
             returnedData.Close()
 
             mailto = Nothing
-            mailtoo = Nothing
-            sub2 = Nothing
+            mailAddresses = Nothing
+            mailSubject = Nothing
             frm1.Label2.Text = Nothing
-            Cnt3 = 0
+            mailCnt = 0
             elm = 0
 
         Catch ex As Exception
@@ -266,10 +266,10 @@ Public Class ReminderScanner
     Public Shared Sub ExchangeStartSearch()
         Dim Cnt As Integer = 0
         Dim users As String()
-        Dim sender As String
+        Dim userList As String
         Try
-            sender = Settings("usrlst", Nothing, 0)
-            users = sender.Split("|")
+            userList = Settings("usrlst", Nothing, 0)
+            users = userList.Split("|")
             For Cnt = 0 To UBound(users)
                 frm1.Label9.BackColor = Color.PaleGoldenrod
                 frm1.Label9.Text = "Searching: " & users(Cnt)
@@ -320,7 +320,7 @@ Public Class ReminderScanner
                       " ORDER BY ""urn:schemas:calendar:remindernexttime"" ASC" & _
                       "</g:sql></g:searchrequest>"
 
-            Dim searchmanager() As Byte
+            Dim searchBody() As Byte
             Dim elm As Integer
 
             Dim myCredentials As New CredentialCache()
@@ -329,10 +329,10 @@ Public Class ReminderScanner
             myRequest.Credentials = myCredentials
             myRequest.ContentType = "text/xml"
             myRequest.Method = "SEARCH"
-            searchmanager = System.Text.Encoding.UTF8.GetBytes(eFilter)
-            myRequest.ContentLength = searchmanager.Length
+            searchBody = System.Text.Encoding.UTF8.GetBytes(eFilter)
+            myRequest.ContentLength = searchBody.Length
             Dim dataStream As Stream = myRequest.GetRequestStream()
-            dataStream.Write(searchmanager, 0, searchmanager.Length)
+            dataStream.Write(searchBody, 0, searchBody.Length)
             dataStream.Close()
             myRequest.Headers.Add("Translate", "F")
             Dim returnedData As HttpWebResponse = DirectCast(myRequest.GetResponse(), HttpWebResponse)
@@ -340,25 +340,25 @@ Public Class ReminderScanner
             Dim xmlDOM As New XmlDocument
             xmlDOM.Load(responseStream)
 
-            Dim thedtNodes As XmlNodeList = xmlDOM.GetElementsByTagName("d:remindernexttime")
-            Dim rembut As Date
-            If thedtNodes.Count > 0 Then
-                For elm = 0 To thedtNodes.Count - 1
+            Dim reminderNodes As XmlNodeList = xmlDOM.GetElementsByTagName("d:remindernexttime")
+            Dim userNextRemTime As Date
+            If reminderNodes.Count > 0 Then
+                For elm = 0 To reminderNodes.Count - 1
                     ' A Date compared with Nothing is compared with Date.MinValue. NextRemTime is
                     ' shared and never reset here, so it keeps the earliest time seen across all
-                    ' users and scans. rembut is the earliest for this user only.
-                    If NextRemTime = Nothing Then NextRemTime = CDate(thedtNodes(elm).InnerText)
-                    If CDate(thedtNodes(elm).InnerText) < NextRemTime Then
-                        NextRemTime = CDate(thedtNodes(elm).InnerText)
+                    ' users and scans. userNextRemTime is the earliest for this user only.
+                    If NextRemTime = Nothing Then NextRemTime = CDate(reminderNodes(elm).InnerText)
+                    If CDate(reminderNodes(elm).InnerText) < NextRemTime Then
+                        NextRemTime = CDate(reminderNodes(elm).InnerText)
                     End If
-                    If rembut = Nothing Then rembut = CDate(thedtNodes(elm).InnerText)
-                    If CDate(thedtNodes(elm).InnerText) < rembut Then
-                        rembut = CDate(thedtNodes(elm).InnerText)
+                    If userNextRemTime = Nothing Then userNextRemTime = CDate(reminderNodes(elm).InnerText)
+                    If CDate(reminderNodes(elm).InnerText) < userNextRemTime Then
+                        userNextRemTime = CDate(reminderNodes(elm).InnerText)
                     End If
                 Next
                 If frm1.CheckBox3.Checked Then
-                    logging(exUser, "reminders", "Total: " & thedtNodes.Count & _
-                            "  first available: " & rembut.ToString("dd.MM.yy - HH:mm"))
+                    logging(exUser, "reminders", "Total: " & reminderNodes.Count & _
+                            "  first available: " & userNextRemTime.ToString("dd.MM.yy - HH:mm"))
                 End If
             Else
                 If frm1.CheckBox3.Checked Then logging(exUser, "reminders", "no reminders")
@@ -539,20 +539,20 @@ Public Class ReminderScanner
     ''' empty.
     ''' </summary>
     Public Shared Sub logging(ByVal txt1 As String, ByVal txt2 As String, ByVal txt3 As String, Optional ByVal txt4 As String = Nothing)
-        Dim cnt4 As Integer
+        Dim itemCount As Integer
         Try
 
             frm1.ListView1.Items.Add(Now)
 
-            cnt4 = frm1.ListView1.Items.Count
+            itemCount = frm1.ListView1.Items.Count
 
-            frm1.ListView1.Items(cnt4 - 1).SubItems.Add(txt1)
-            frm1.ListView1.Items(cnt4 - 1).SubItems.Add(txt2)
-            frm1.ListView1.Items(cnt4 - 1).SubItems.Add(txt3)
-            frm1.ListView1.Items(cnt4 - 1).SubItems.Add(txt4)
+            frm1.ListView1.Items(itemCount - 1).SubItems.Add(txt1)
+            frm1.ListView1.Items(itemCount - 1).SubItems.Add(txt2)
+            frm1.ListView1.Items(itemCount - 1).SubItems.Add(txt3)
+            frm1.ListView1.Items(itemCount - 1).SubItems.Add(txt4)
             ' CheckBox7 keeps the newest row scrolled into view.
             If frm1.CheckBox7.Checked = True Then
-                frm1.ListView1.Items(cnt4 - 1).EnsureVisible()
+                frm1.ListView1.Items(itemCount - 1).EnsureVisible()
             End If
 
         Catch ex As Exception

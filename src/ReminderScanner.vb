@@ -379,17 +379,17 @@ Public Class ReminderScanner
                                        ByVal eMailSub As String, ByVal eMailSender As String)
 
         Dim mailBody As String
-        Dim url1 As String
+        Dim mailboxUrl As String
         Dim user1, pass1, domain1, server1 As String
-        Dim reciever, subject, mailTxt, senderDrop, drafted As String
+        Dim receiver, subject, mailTxt, submissionUrl, draftUrl As String
 
-        Dim request1usr As HttpWebRequest
-        Dim requestBODY1usr As Byte()
-        Dim requestStreamer1usr As Stream
+        Dim putRequest As HttpWebRequest
+        Dim putBody As Byte()
+        Dim putStream As Stream
 
-        Dim request2usr As HttpWebRequest
-        Dim myResponse As HttpWebResponse
-        Dim myrequest0 As HttpWebResponse
+        Dim moveRequest As HttpWebRequest
+        Dim moveResponse As HttpWebResponse
+        Dim putResponse As HttpWebResponse
 
         Try
 
@@ -400,7 +400,7 @@ Public Class ReminderScanner
             user1 = Settings("usa", Nothing, 0)
 
             ' CR and LF are replaced so a value cannot start a new header line in the raw message.
-            reciever = HeaderText(eMail)
+            receiver = HeaderText(eMail)
 
             subject = HeaderText(eMailSub)
             mailTxt = eMailtxt
@@ -409,18 +409,18 @@ Public Class ReminderScanner
             ' rather than the calendar owner's.
             If frm1.CheckBox8.Checked = False Then eMailSender = user1
 
-            ' url1 only keys the credential cache, which matches requests by URI prefix. Both the
-            ' drafts and the submission URLs fall under it.
+            ' mailboxUrl only keys the credential cache, which matches requests by URI prefix. Both
+            ' the drafts and the submission URLs fall under it.
             ' Any scheme is stripped from the URLs, as the search does; server1 stays as entered
             ' for the banner check below.
             Dim eServer As String = server1.Replace("http://", "").Replace("https://", "")
-            url1 = "http://" & eServer & "/exchange/" & eMailSender
+            mailboxUrl = "http://" & eServer & "/exchange/" & eMailSender
             ' Moving the draft to this submission URI is what makes Exchange send it. The PUT
             ' alone only stores a draft.
-            senderDrop = "http://" & eServer & "/exchange/" & eMailSender & "/##DavMailSubmissionURI##/"
+            submissionUrl = "http://" & eServer & "/exchange/" & eMailSender & "/##DavMailSubmissionURI##/"
             ' The draft path is built from the subject, so reminders with the same subject use the
             ' same draft URL.
-            drafted = "http://" & eServer & "/exchange/" & eMailSender & "/drafts/" & Uri.EscapeDataString(subject & "") & ".eml"
+            draftUrl = "http://" & eServer & "/exchange/" & eMailSender & "/drafts/" & Uri.EscapeDataString(subject & "") & ".eml"
 
             ' The body is wrapped with a banner line before and after only when both the server
             ' and the domain differ from these names.
@@ -429,7 +429,7 @@ Public Class ReminderScanner
             End If
 
 
-            mailBody = "To: " & reciever & _
+            mailBody = "To: " & receiver & _
             vbCrLf & "Subject: " & subject & _
             vbCrLf & "Date: " & Date.Now & _
             vbCrLf & "X-Mailer: test mailer" & _
@@ -441,42 +441,42 @@ Public Class ReminderScanner
             mailTxt
 
 
-            Dim myCredentials1usr As New CredentialCache()
-            myCredentials1usr.Add(New Uri(url1), "NTLM", New NetworkCredential(user1, pass1, domain1))
+            Dim myCredentials As New CredentialCache()
+            myCredentials.Add(New Uri(mailboxUrl), "NTLM", New NetworkCredential(user1, pass1, domain1))
 
-            request1usr = DirectCast(WebRequest.Create(drafted), HttpWebRequest)
-            request1usr.Credentials = myCredentials1usr
-            request1usr.Method = "PUT"
+            putRequest = DirectCast(WebRequest.Create(draftUrl), HttpWebRequest)
+            putRequest.Credentials = myCredentials
+            putRequest.Method = "PUT"
 
-            requestBODY1usr = Encoding.UTF8.GetBytes(mailBody)
-            request1usr.ContentLength = requestBODY1usr.Length
+            putBody = Encoding.UTF8.GetBytes(mailBody)
+            putRequest.ContentLength = putBody.Length
 
-            requestStreamer1usr = request1usr.GetRequestStream
+            putStream = putRequest.GetRequestStream
 
-            requestStreamer1usr.Write(requestBODY1usr, 0, requestBODY1usr.Length)
-            requestStreamer1usr.Close()
+            putStream.Write(putBody, 0, putBody.Length)
+            putStream.Close()
 
-            request1usr.ContentType = "message/rfc822"
+            putRequest.ContentType = "message/rfc822"
 
-            myrequest0 = DirectCast(request1usr.GetResponse(), HttpWebResponse)
+            putResponse = DirectCast(putRequest.GetResponse(), HttpWebResponse)
             ' Closed before the MOVE: the SEARCH response may still hold a connection, and
             ' HttpWebRequest opens at most two to one server.
-            myrequest0.Close()
+            putResponse.Close()
 
-            request2usr = DirectCast(WebRequest.Create(drafted), HttpWebRequest)
-            request2usr.Credentials = myCredentials1usr
+            moveRequest = DirectCast(WebRequest.Create(draftUrl), HttpWebRequest)
+            moveRequest.Credentials = myCredentials
             ' Set its Method property to "MOVE".
-            request2usr.Method = "MOVE"
+            moveRequest.Method = "MOVE"
             ' Add the "Destination" header.
-            request2usr.Headers.Add("Destination", senderDrop)
+            moveRequest.Headers.Add("Destination", submissionUrl)
             ' Get a WebResponse object using its GetResponse method.
-            myResponse = DirectCast(request2usr.GetResponse, HttpWebResponse)
+            moveResponse = DirectCast(moveRequest.GetResponse, HttpWebResponse)
 
             If frm1.CheckBox1.Checked Then
                 logging(eMailSender, eMail, eMailtxt, "Sent")
             End If
 
-            myResponse.Close()
+            moveResponse.Close()
 
         Catch ex As Exception
             If frm1.CheckBox1.Checked Then
